@@ -583,7 +583,7 @@ Public Class PushService
         Try
             For intIndex As Integer = 0 To arrTargets.Length - 1
                 With arrTargets(intIndex)
-                    GetCurrentTargets(intIndex) = .Email
+                    GetCurrentTargets.SetValue(.Email, intIndex)
                 End With
             Next
         Catch ex As Exception
