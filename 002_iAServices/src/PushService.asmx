@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="PushService.asmx.vb" Class="iAServices.PushService" %>
