@@ -8,7 +8,155 @@ Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.Xml.Serialization
 
+'''<remarks/>
+<System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.1433"),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Web.Services.WebServiceBindingAttribute(Name:="PushServiceSoap", [Namespace]:="http://services.welvitec.net/")>  _
+Partial Public Class PushService
+    Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+    
+    Private pushBrowserChannelOperationCompleted As System.Threading.SendOrPostCallback
+    
+    Private deleteBrowserChannelForListOperationCompleted As System.Threading.SendOrPostCallback
+    
+    Private deleteBrowserChannelOperationCompleted As System.Threading.SendOrPostCallback
+    
+    Private getPushListsOperationCompleted As System.Threading.SendOrPostCallback
+    
+    '''<remarks/>
+    Public Sub New()
+        MyBase.New
+        Me.Url = Global.TestPushService.PushService.My.MySettings.Default.TestPushService_PushService1_PushService
+    End Sub
+    
+    '''<remarks/>
+    Public Event pushBrowserChannelCompleted As pushBrowserChannelCompletedEventHandler
+    
+    '''<remarks/>
+    Public Event deleteBrowserChannelForListCompleted As deleteBrowserChannelForListCompletedEventHandler
+    
+    '''<remarks/>
+    Public Event deleteBrowserChannelCompleted As deleteBrowserChannelCompletedEventHandler
+    
+    '''<remarks/>
+    Public Event getPushListsCompleted As getPushListsCompletedEventHandler
+    
+    '''<remarks/>
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://services.welvitec.net/pushBrowserChannel", RequestNamespace:="http://services.welvitec.net/", ResponseNamespace:="http://services.welvitec.net/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+    Public Function pushBrowserChannel(ByVal contentURL As String, ByVal title As String, ByVal description As String, ByVal channelId As String, ByVal readIconURL As String, ByVal unreadIconURL As String, ByVal ribbonPosition As Integer, ByVal priority As pushPriority, ByVal deliverBefore As Date, ByVal cacheDays As Integer, <System.Xml.Serialization.XmlElementAttribute(DataType:="base64Binary")> ByVal rawContent() As Byte, ByVal includeLinkDepth As Integer, ByVal maxLinkCount As Integer, ByVal notifyURL As String, ByVal makeActive As Boolean, ByVal targetList() As String) As pushResult()
+        Dim results() As Object = Me.Invoke("pushBrowserChannel", New Object() {contentURL, title, description, channelId, readIconURL, unreadIconURL, ribbonPosition, priority, deliverBefore, cacheDays, rawContent, includeLinkDepth, maxLinkCount, notifyURL, makeActive, targetList})
+        Return CType(results(0),pushResult())
+    End Function
+    
+    '''<remarks/>
+    Public Overloads Sub pushBrowserChannelAsync(ByVal contentURL As String, ByVal title As String, ByVal description As String, ByVal channelId As String, ByVal readIconURL As String, ByVal unreadIconURL As String, ByVal ribbonPosition As Integer, ByVal priority As pushPriority, ByVal deliverBefore As Date, ByVal cacheDays As Integer, ByVal rawContent() As Byte, ByVal includeLinkDepth As Integer, ByVal maxLinkCount As Integer, ByVal notifyURL As String, ByVal makeActive As Boolean, ByVal targetList() As String)
+        Me.pushBrowserChannelAsync(contentURL, title, description, channelId, readIconURL, unreadIconURL, ribbonPosition, priority, deliverBefore, cacheDays, rawContent, includeLinkDepth, maxLinkCount, notifyURL, makeActive, targetList, Nothing)
+    End Sub
+    
+    '''<remarks/>
+    Public Overloads Sub pushBrowserChannelAsync(ByVal contentURL As String, ByVal title As String, ByVal description As String, ByVal channelId As String, ByVal readIconURL As String, ByVal unreadIconURL As String, ByVal ribbonPosition As Integer, ByVal priority As pushPriority, ByVal deliverBefore As Date, ByVal cacheDays As Integer, ByVal rawContent() As Byte, ByVal includeLinkDepth As Integer, ByVal maxLinkCount As Integer, ByVal notifyURL As String, ByVal makeActive As Boolean, ByVal targetList() As String, ByVal userState As Object)
+        If (Me.pushBrowserChannelOperationCompleted Is Nothing) Then
+            Me.pushBrowserChannelOperationCompleted = AddressOf Me.OnpushBrowserChannelOperationCompleted
+        End If
+        Me.InvokeAsync("pushBrowserChannel", New Object() {contentURL, title, description, channelId, readIconURL, unreadIconURL, ribbonPosition, priority, deliverBefore, cacheDays, rawContent, includeLinkDepth, maxLinkCount, notifyURL, makeActive, targetList}, Me.pushBrowserChannelOperationCompleted, userState)
+    End Sub
+    
+    Private Sub OnpushBrowserChannelOperationCompleted(ByVal arg As Object)
+        If (Not (Me.pushBrowserChannelCompletedEvent) Is Nothing) Then
+            Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
+            RaiseEvent pushBrowserChannelCompleted(Me, New pushBrowserChannelCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+        End If
+    End Sub
+    
+    '''<remarks/>
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://services.welvitec.net/deleteBrowserChannelForList", RequestNamespace:="http://services.welvitec.net/", ResponseNamespace:="http://services.welvitec.net/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+    Public Function deleteBrowserChannelForList(ByVal channelId As String, ByVal notifyURL As String, ByVal targetList() As String) As pushResult()
+        Dim results() As Object = Me.Invoke("deleteBrowserChannelForList", New Object() {channelId, notifyURL, targetList})
+        Return CType(results(0),pushResult())
+    End Function
+    
+    '''<remarks/>
+    Public Overloads Sub deleteBrowserChannelForListAsync(ByVal channelId As String, ByVal notifyURL As String, ByVal targetList() As String)
+        Me.deleteBrowserChannelForListAsync(channelId, notifyURL, targetList, Nothing)
+    End Sub
+    
+    '''<remarks/>
+    Public Overloads Sub deleteBrowserChannelForListAsync(ByVal channelId As String, ByVal notifyURL As String, ByVal targetList() As String, ByVal userState As Object)
+        If (Me.deleteBrowserChannelForListOperationCompleted Is Nothing) Then
+            Me.deleteBrowserChannelForListOperationCompleted = AddressOf Me.OndeleteBrowserChannelForListOperationCompleted
+        End If
+        Me.InvokeAsync("deleteBrowserChannelForList", New Object() {channelId, notifyURL, targetList}, Me.deleteBrowserChannelForListOperationCompleted, userState)
+    End Sub
+    
+    Private Sub OndeleteBrowserChannelForListOperationCompleted(ByVal arg As Object)
+        If (Not (Me.deleteBrowserChannelForListCompletedEvent) Is Nothing) Then
+            Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
+            RaiseEvent deleteBrowserChannelForListCompleted(Me, New deleteBrowserChannelForListCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+        End If
+    End Sub
+    
+    '''<remarks/>
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://services.welvitec.net/deleteBrowserChannel", RequestNamespace:="http://services.welvitec.net/", ResponseNamespace:="http://services.welvitec.net/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+    Public Function deleteBrowserChannel(ByVal channelId As String, ByVal notifyURL As String) As pushResult()
+        Dim results() As Object = Me.Invoke("deleteBrowserChannel", New Object() {channelId, notifyURL})
+        Return CType(results(0),pushResult())
+    End Function
+    
+    '''<remarks/>
+    Public Overloads Sub deleteBrowserChannelAsync(ByVal channelId As String, ByVal notifyURL As String)
+        Me.deleteBrowserChannelAsync(channelId, notifyURL, Nothing)
+    End Sub
+    
+    '''<remarks/>
+    Public Overloads Sub deleteBrowserChannelAsync(ByVal channelId As String, ByVal notifyURL As String, ByVal userState As Object)
+        If (Me.deleteBrowserChannelOperationCompleted Is Nothing) Then
+            Me.deleteBrowserChannelOperationCompleted = AddressOf Me.OndeleteBrowserChannelOperationCompleted
+        End If
+        Me.InvokeAsync("deleteBrowserChannel", New Object() {channelId, notifyURL}, Me.deleteBrowserChannelOperationCompleted, userState)
+    End Sub
+    
+    Private Sub OndeleteBrowserChannelOperationCompleted(ByVal arg As Object)
+        If (Not (Me.deleteBrowserChannelCompletedEvent) Is Nothing) Then
+            Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
+            RaiseEvent deleteBrowserChannelCompleted(Me, New deleteBrowserChannelCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+        End If
+    End Sub
+    
+    '''<remarks/>
+    <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://services.welvitec.net/getPushLists", RequestNamespace:="http://services.welvitec.net/", ResponseNamespace:="http://services.welvitec.net/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+    Public Function getPushLists() As pushList()
+        Dim results() As Object = Me.Invoke("getPushLists", New Object(-1) {})
+        Return CType(results(0),pushList())
+    End Function
+    
+    '''<remarks/>
+    Public Overloads Sub getPushListsAsync()
+        Me.getPushListsAsync(Nothing)
+    End Sub
+    
+    '''<remarks/>
+    Public Overloads Sub getPushListsAsync(ByVal userState As Object)
+        If (Me.getPushListsOperationCompleted Is Nothing) Then
+            Me.getPushListsOperationCompleted = AddressOf Me.OngetPushListsOperationCompleted
+        End If
+        Me.InvokeAsync("getPushLists", New Object(-1) {}, Me.getPushListsOperationCompleted, userState)
+    End Sub
+    
+    Private Sub OngetPushListsOperationCompleted(ByVal arg As Object)
+        If (Not (Me.getPushListsCompletedEvent) Is Nothing) Then
+            Dim invokeArgs As System.Web.Services.Protocols.InvokeCompletedEventArgs = CType(arg,System.Web.Services.Protocols.InvokeCompletedEventArgs)
+            RaiseEvent getPushListsCompleted(Me, New getPushListsCompletedEventArgs(invokeArgs.Results, invokeArgs.Error, invokeArgs.Cancelled, invokeArgs.UserState))
+        End If
+    End Sub
+    
+    '''<remarks/>
+    Public Shadows Sub CancelAsync(ByVal userState As Object)
+        MyBase.CancelAsync(userState)
+    End Sub
+End Class
 
+'''<remarks/>
 <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "2.0.50727.1433"),  _
  System.SerializableAttribute(),  _
  System.Diagnostics.DebuggerStepThroughAttribute(),  _
