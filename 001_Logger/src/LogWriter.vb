@@ -310,11 +310,10 @@ Public Class LogWriter
         Dim dirLogPath As DirectoryInfo
 
         ' One subdir for each day of the week	ex: Mon, Tue
-        ' Backslashes separate folders, whatever the platform's separator
-        strDir = (mstrLogPath & Format(DateTime.Today, "ddd")).Replace("\"c, Path.DirectorySeparatorChar)
+        strDir = mstrLogPath & Format(DateTime.Today, "ddd")
         ' The path is set before the Try, so it is still returned when creating the folder
         ' fails. LogToFile then catches the failed write.
-        GetCurrentLogPath = strDir & Path.DirectorySeparatorChar & mstrLogName
+        GetCurrentLogPath = strDir & "\" & mstrLogName
         Try
             ' Log path may have extra \
             Do While strDir.Contains("\\")
