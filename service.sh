@@ -3,7 +3,8 @@
 # of /iAServices and nginx in front of it. Run from anywhere after a build:
 #   bash service.sh start    # then http://localhost/iAServices/PushService.asmx answers
 #   bash service.sh stop
-# Runtime files (pids, logs, the service's log) go to .run/ in the repository.
+# Pids and the hosts' output go to .run/ in the repository; the service's own log goes to
+# Web.config's LogPath.
 set -e
 cd "$(dirname "$0")"
 export MONO_IOMAP=all

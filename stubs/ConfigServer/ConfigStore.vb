@@ -52,11 +52,11 @@ Public Class ConfigStore
         tblList.Columns.Add("DisplayName")
         tblList.Columns.Add("DL", GetType(Boolean))
         For Each strAddress As String In arrAddresses
-            If Len(Trim(strAddress)) = 0 Then Continue For
-            Dim drDL As DataRow = mdsData.Tables("DistributionList").Rows.Find(strAddress.Trim)
-            Dim drUser As DataRow = mdsData.Tables("User").Rows.Find(strAddress.Trim)
-            Dim drKnown As DataRow = If(drDL, drUser)
-            tblList.Rows.Add(strAddress.Trim, If(drKnown Is Nothing, strAddress.Trim, drKnown.Item("DisplayName")), Not drDL Is Nothing)
+            Dim strSMTP As String = Trim(strAddress)
+            If Len(strSMTP) = 0 Then Continue For
+            Dim drDL As DataRow = mdsData.Tables("DistributionList").Rows.Find(strSMTP)
+            Dim drKnown As DataRow = If(drDL, mdsData.Tables("User").Rows.Find(strSMTP))
+            tblList.Rows.Add(strSMTP, If(drKnown Is Nothing, strSMTP, drKnown.Item("DisplayName")), Not drDL Is Nothing)
         Next
         Return tblList
     End Function
