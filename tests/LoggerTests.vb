@@ -42,6 +42,16 @@ Public Class LoggerTests
     End Sub
 
     <Fact>
+    Public Sub MissingLevelSettingsGiveTheDefaultLevels()
+        ' The tests' configuration names no TraceLevel and no EventLevel
+        Dim objLog As New Logger.LogWriter With {.LogPath = mstrFolder, .LogName = "Test.log"}
+        objLog.Info("I", "information")
+        objLog.Verbose("V", "verbose")
+        Assert.Single(LogLines())
+        Assert.Equal(EventLogEntryType.Warning, objLog.EventLogLevel)
+    End Sub
+
+    <Fact>
     Public Sub InitWritesSeparator()
         NewWriter(TraceLevel.Info).Init()
         Assert.Equal({"", New String("="c, 15)}, LogLines())

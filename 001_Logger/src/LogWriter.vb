@@ -269,27 +269,34 @@ Public Class LogWriter
                 strNewPath = Path.GetTempFileName()
                 sr = New StreamReader(strPath)
                 sw = New StreamWriter(strNewPath)
-                ' Cut off start of file
-                sb = New Text.StringBuilder
-                ' Drops whole lines until the characters dropped reach intLen. Line breaks are
-                ' not counted, so the cut lands on a line boundary slightly past the limit.
-                While sb.Length < intLen
-                    sb.Append(sr.ReadLine)
-                End While
-                ' Write rest of file to temp file
-                While sr.Peek <> -1
-                    sw.WriteLine(sr.ReadLine)
-                End While
-                ' The reader must be closed before the delete, and the writer before the move,
-                ' or the open handles block those calls. The caller holds mobjLock for this
-                ' whole swap.
-                sr.Close()
-                ' Remove old log file
-                File.Delete(strPath)
-                ' Move new truncated log file
-                sw.Flush()
-                sw.Close()
-                File.Move(strNewPath, strPath)
+                Try
+                    ' Cut off start of file
+                    sb = New Text.StringBuilder
+                    ' Drops whole lines until the characters dropped reach intLen. Line breaks are
+                    ' not counted, so the cut lands on a line boundary slightly past the limit.
+                    While sb.Length < intLen
+                        sb.Append(sr.ReadLine)
+                    End While
+                    ' Write rest of file to temp file
+                    While sr.Peek <> -1
+                        sw.WriteLine(sr.ReadLine)
+                    End While
+                    ' The reader must be closed before the delete, and the writer before the move,
+                    ' or the open handles block those calls. The caller holds mobjLock for this
+                    ' whole swap.
+                    sr.Close()
+                    ' Remove old log file
+                    File.Delete(strPath)
+                    ' Move new truncated log file
+                    sw.Flush()
+                    sw.Close()
+                    File.Move(strNewPath, strPath)
+                Finally
+                    ' A failed swap still releases both files, and drops the temp file while the log is still there
+                    sr.Close()
+                    sw.Close()
+                    If File.Exists(strPath) AndAlso File.Exists(strNewPath) Then File.Delete(strNewPath)
+                End Try
             End If
         End If
     End Sub
@@ -327,7 +334,7 @@ Public Class LogWriter
                 ' Lock log folder so no conflicts can occur
                 SyncLock mobjLock
                     ' If file is old, delete it
-                    If File.GetLastWriteTime(GetCurrentLogPath).Day <> DateTime.Today.Day Then
+                    If File.GetLastWriteTime(GetCurrentLogPath).Date <> DateTime.Today Then
                         File.Delete(GetCurrentLogPath)
                     Else
                         ' Otherwise, truncate it if necessary
@@ -345,13 +352,14 @@ Public Class LogWriter
         Dim nvcConfig As Specialized.NameValueCollection
 
         ' A missing or unreadable setting is skipped and the rest still load. Missing LogPath
-        ' and LogName fall back in their setters, and a missing LogMax becomes 0.
+        ' and LogName fall back in their setters, a missing LogMax becomes 0, and missing levels
+        ' take the Case Else defaults.
         On Error Resume Next
         nvcConfig = ConfigurationManager.AppSettings
         LogPath = nvcConfig("LogPath")
         LogName = nvcConfig("LogName")
         LogMax = CInt(nvcConfig("LogMax"))
-        Select Case nvcConfig("TraceLevel").ToLower
+        Select Case LCase(nvcConfig("TraceLevel"))
             Case "off", "none"
                 TraceLevel = TraceLevel.Off           ' Log nothing, including fatal errors
             Case "error"
@@ -365,7 +373,7 @@ Public Class LogWriter
             Case Else
                 TraceLevel = TraceLevel.Info          ' Log error, warning, and information messages
         End Select
-        Select Case nvcConfig("EventLevel").ToLower
+        Select Case LCase(nvcConfig("EventLevel"))
             Case "off", "none"                                ' Write absolutely nothing to the event log (default for EventLogEntryType)
                 ' 0 is below Error, so the check in LogEvent never passes.
                 EventLogLevel = 0                             ' 0 is not an EventLogEntryType
