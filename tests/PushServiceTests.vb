@@ -42,11 +42,11 @@ Public Class PushServiceTests
     End Sub
 
     <Fact>
-    Public Sub DeleteForListMarksChannelDeleted()
+    Public Sub DeleteForListLeavesChannelUndeleted()
         Push("http://localhost:1/none", mstrTitle, "", {"anna@example.com"})
         Dim arrResults() As pushResult = mSvc.deleteBrowserChannelForList(Listed(mstrTitle).channelId, "", {"anna@example.com", "nobody@example.com"})
         Assert.Equal({403, 404}, arrResults.Select(Function(r) r.resultCode).ToArray)
-        Assert.Matches("^" & mstrTitle & " deleted \d{4}-\d\d-\d\d \d\d:\d\d$", Listed(mstrTitle).name)
+        Assert.Equal(mstrTitle, Listed(mstrTitle).name)
     End Sub
 
     <Fact>

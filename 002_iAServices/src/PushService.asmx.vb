@@ -751,7 +751,7 @@ Public Class PushService
                     .resultCode = objResult.ResultCode
                 End With
             Next
-            SetChannelDeleteFlag(objExistingDL, remoteConfig)
+            If blnCurrentTargets Then SetChannelDeleteFlag(objExistingDL, remoteConfig)
             If arrAdditional.Length > 0 Then
                 intLastPushTotal = arrResults.Length
                 ReDim Preserve arrResults(arrResults.Length + arrAdditional.Length - 1)
@@ -769,6 +769,11 @@ Public Class PushService
 
         Catch ex As Exception
             mLog.Error(strFunctName, ex.ToString)
+            ReDim arrResults(0)
+            arrResults(0).action = pushAction.none
+            arrResults(0).channelId = channelId
+            arrResults(0).resultCode = 500
+            arrResults(0).result = "Internal error"
         End Try
         Return arrResults
     End Function
