@@ -506,7 +506,7 @@ Public Class PushService
                     End If
                 End If
 
-                If .Priority > 0 Then
+                If strPriority > 0 Then
                     If Not .Priority = strPriority Then
                         .Priority = strPriority
                         MergeBrowserListData = True
@@ -563,6 +563,7 @@ Public Class PushService
                 .Inactive = blnInactive
                 .LinkDepth = intLinkDepth
                 .MaxLinks = 20
+                If intMaxLinkCount > 0 Then .MaxLinks = intMaxLinkCount
                 .Name = strTitle
                 .NotifyURL = strNotifyURL
                 .Priority = strPriority
