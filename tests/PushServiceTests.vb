@@ -1,3 +1,4 @@
+Imports System.IO
 Imports System.Text.RegularExpressions
 Imports Xunit
 Imports TestPushService.PushService
@@ -6,6 +7,13 @@ Imports TestPushService.PushService
 Public Class PushServiceTests
     Private mSvc As New PushService
     Private mstrTitle As String = "Channel " & Guid.NewGuid.ToString("N")
+
+    ' Signs in with the account that service.sh start writes for the service's Basic authentication
+    Public Sub New()
+        Dim strUsers As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "002_iAServices", "src", "App_Data", "users.xml")
+        Dim xUser As XElement = XElement.Load(strUsers).<user>.First
+        mSvc.Credentials = New Net.NetworkCredential(xUser.@name, xUser.@password)
+    End Sub
 
     Private Function Push(ByVal strContentURL As String, ByVal strTitle As String, ByVal strChannelID As String, ByVal arrTargets() As String, Optional ByVal strDescription As String = "") As pushResult()
         Return mSvc.pushBrowserChannel(strContentURL, strTitle, strDescription, strChannelID, "", "", 0, pushPriority.medium, Date.MinValue, 1, Nothing, 1, 5, "", True, arrTargets)
@@ -76,6 +84,12 @@ Public Class PushServiceTests
         Dim objUnknown As pushResult = mSvc.deleteBrowserChannel("no-such-channel", "").Single
         Assert.Equal("Invalid channelId", objUnknown.result)
         Assert.Equal(400, objUnknown.resultCode)
+    End Sub
+
+    <Fact>
+    Public Sub CallerWhoDoesNotSignInIsRefused()
+        Dim ex As Net.WebException = Assert.Throws(Of Net.WebException)(Function() New PushService().deleteBrowserChannel("no-such-channel", ""))
+        Assert.Equal(Net.HttpStatusCode.Unauthorized, CType(ex.Response, Net.HttpWebResponse).StatusCode)
     End Sub
 
     <Fact>

@@ -416,7 +416,7 @@ Public Class PushService
         ValidateUser = False
         Try
             Dim strCaller As String = Replace(SourceProc, ClassName, "")
-            ValidateUser = True
+            ValidateUser = Context.User.Identity.IsAuthenticated
         Catch ex As Exception
             mLog.Error(strFunctName, ex.ToString)
         End Try

@@ -2,8 +2,10 @@ Imports TestPushService.PushService
 
 ' Example: calls the running PushService (default URL http://localhost/iAServices/PushService.asmx)
 Module Program
-    Sub Main()
+    Sub Main(ByVal args() As String)
         Dim svc As New PushService
+        ' PushClientExample <name> <password>: an account of the service (002_iAServices/src/App_Data/users.xml)
+        svc.Credentials = New Net.NetworkCredential(args(0), args(1))
         Dim strTitle As String = "Example " & Now.ToString("HH:mm:ss")
         Console.WriteLine("pushBrowserChannel ""{0}"":", strTitle)
         PrintResults(svc.pushBrowserChannel(svc.Url, strTitle, "example channel", "", "", "", 0, pushPriority.medium, Date.MinValue, 1, Nothing, 1, 5, "", True,
