@@ -144,8 +144,8 @@ Public Class LogWriter
     Sub [Error](ByVal strProc As String, ByVal strMsg As String)
         Dim strLogMsg As String
 
-        ' TraceLevel.Off is 0, so errors reach the file at every level except Off.
-        If TraceLevel > 0 Then
+        ' Errors reach the file at every level except Off.
+        If TraceLevel > TraceLevel.Off Then
             strLogMsg = strProc & " (" & strMsg & ")"
             LogToFile(strLogMsg)
         End If
