@@ -164,11 +164,6 @@ Public Class PushService
             pm = New iAPush.PushMgr
             With remoteConfig
                 Dim tblTargetList As DataTable
-                tblTargetLicense = Nothing
-                tblTargetDev = Nothing
-                tblTargetUsers = Nothing
-                tblTargetSvcs = Nothing
-                tblTargetList = Nothing
                 tblTargetList = .ExpandAddressList("TargetList", targetList)
                 tblTargetLicense = .GetTable(iAService.IConfig.iAType.License.ToString)
                 tblTargetDev = .GetTable(iAService.IConfig.iAType.Device.ToString)
@@ -441,7 +436,7 @@ Public Class PushService
         End Try
     End Function
 
-    Private Function MergeBrowserListData(ByRef objMBL As iAService.BrowserList, ByVal strContentURL As String, ByVal strTitle As String, ByVal strDescription As String, ByVal strReadIconURL As String, ByVal strUnreadIconURL As String, ByVal intRibbonPosition As Integer, ByVal strPriority As pushPriority, ByVal datDeliverBefore As Date, ByVal intCacheDays As Integer, ByVal intLinkDepth As Integer, ByVal intMaxLinkCount As Integer, ByVal strNotifyURL As String, ByVal blnInactive As Boolean) As Boolean
+    Private Function MergeBrowserListData(ByRef objMBL As iAService.BrowserList, ByVal strContentURL As String, ByVal strTitle As String, ByVal strDescription As String, ByVal strReadIconURL As String, ByVal strUnreadIconURL As String, ByVal intRibbonPosition As Integer, ByVal intPriority As pushPriority, ByVal datDeliverBefore As Date, ByVal intCacheDays As Integer, ByVal intLinkDepth As Integer, ByVal intMaxLinkCount As Integer, ByVal strNotifyURL As String, ByVal blnInactive As Boolean) As Boolean
         Dim strFunctName As String = ClassName + "MergeBrowserListData"
         MergeBrowserListData = False
         Try
@@ -506,9 +501,9 @@ Public Class PushService
                     End If
                 End If
 
-                If strPriority > 0 Then
-                    If Not .Priority = strPriority Then
-                        .Priority = strPriority
+                If intPriority > 0 Then
+                    If Not .Priority = intPriority Then
+                        .Priority = intPriority
                         MergeBrowserListData = True
                     End If
                 End If
@@ -549,8 +544,8 @@ Public Class PushService
         End Try
     End Function
 
-    Private Function CreateBrowserList(ByVal strContentURL As String, ByVal strTitle As String, ByVal strDescription As String, ByVal strReadIconURL As String, ByVal strUnreadIconURL As String, ByVal intRibbonPosition As Integer, ByVal strPriority As pushPriority, ByVal datDeliverBefore As Date, ByVal intCacheDays As Integer, ByVal intLinkDepth As Integer, ByVal intMaxLinkCount As Integer, ByVal strNotifyURL As String, ByVal blnInactive As Boolean) As iAService.BrowserList
-        Dim strFunctName As String = String.Concat(ClassName, "CreateBrowserList")
+    Private Function CreateBrowserList(ByVal strContentURL As String, ByVal strTitle As String, ByVal strDescription As String, ByVal strReadIconURL As String, ByVal strUnreadIconURL As String, ByVal intRibbonPosition As Integer, ByVal intPriority As pushPriority, ByVal datDeliverBefore As Date, ByVal intCacheDays As Integer, ByVal intLinkDepth As Integer, ByVal intMaxLinkCount As Integer, ByVal strNotifyURL As String, ByVal blnInactive As Boolean) As iAService.BrowserList
+        Dim strFunctName As String = ClassName + "CreateBrowserList"
         CreateBrowserList = New iAService.BrowserList
         Try
             With CreateBrowserList
@@ -566,7 +561,7 @@ Public Class PushService
                 If intMaxLinkCount > 0 Then .MaxLinks = intMaxLinkCount
                 .Name = strTitle
                 .NotifyURL = strNotifyURL
-                .Priority = strPriority
+                .Priority = intPriority
                 .PushType = "Browser-Channel"
                 .ReadIconURL = strReadIconURL
                 .RibbonPosition = intRibbonPosition
@@ -718,11 +713,6 @@ Public Class PushService
             Dim intLastPushTotal As Integer
             Dim intIndex As Integer
             With remoteConfig
-                tblTargetLicense = Nothing
-                tblTargetDev = Nothing
-                tblTargetUsers = Nothing
-                tblTargetSvcs = Nothing
-                tblTargetList = Nothing
                 tblTargetList = .ExpandAddressList("TargetList", targetList)
                 tblTargetLicense = .GetTable(iAService.IConfig.iAType.License.ToString)
                 tblTargetDev = .GetTable(iAService.IConfig.iAType.Device.ToString)
