@@ -12,14 +12,14 @@ mkdir -p .run
 case "$1" in
 start)
     # The account that Web.config's Basic authentication accepts, made once with a random password
-    users=002_iAServices/src/App_Data/users.xml
+    users=iAServices/src/App_Data/users.xml
     [ -f $users ] || { mkdir -p "$(dirname $users)"
         echo "<users><user name=\"pushclient\" password=\"$(od -An -N12 -tx1 /dev/urandom | tr -d ' \n')\" /></users>" > $users; }
     (cd stubs/ConfigServer/bin/Debug/net48 && exec mono ConfigServer.exe) > .run/configserver.out 2>&1 &
     echo $! > .run/configserver.pid
-    fastcgi-mono-server4 --applications=/iAServices:"$PWD/002_iAServices/src" --socket=tcp:127.0.0.1:9000 > .run/fastcgi.out 2>&1 &
+    fastcgi-mono-server4 --applications=/iAServices:"$PWD/iAServices/src" --socket=tcp:127.0.0.1:9000 > .run/fastcgi.out 2>&1 &
     echo $! > .run/fastcgi.pid
-    nginx -c "$PWD/002_iAServices/nginx.conf" -g "pid $PWD/.run/nginx.pid; error_log $PWD/.run/nginx.err;"
+    nginx -c "$PWD/iAServices/nginx.conf" -g "pid $PWD/.run/nginx.pid; error_log $PWD/.run/nginx.err;"
     for i in $(seq 60); do
         # 401 until a caller signs in: the service itself answers
         [ "$(curl -s -o /dev/null -w '%{http_code}' http://localhost/iAServices/PushService.asmx?wsdl)" = 401 ] && { echo "PushService is up"; exit 0; }
@@ -27,7 +27,7 @@ start)
     done
     echo "PushService did not answer; see .run/" >&2; exit 1 ;;
 stop)
-    nginx -c "$PWD/002_iAServices/nginx.conf" -g "pid $PWD/.run/nginx.pid; error_log $PWD/.run/nginx.err;" -s stop || true
+    nginx -c "$PWD/iAServices/nginx.conf" -g "pid $PWD/.run/nginx.pid; error_log $PWD/.run/nginx.err;" -s stop || true
     for p in fastcgi configserver; do
         [ -f .run/$p.pid ] && kill "$(cat .run/$p.pid)" 2>/dev/null || true
         rm -f .run/$p.pid

@@ -10,7 +10,7 @@ Public Class PushServiceTests
 
     ' Signs in with the account that service.sh start writes for the service's Basic authentication
     Public Sub New()
-        Dim strUsers As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "002_iAServices", "src", "App_Data", "users.xml")
+        Dim strUsers As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "iAServices", "src", "App_Data", "users.xml")
         Dim xUser As XElement = XElement.Load(strUsers).<user>.First
         mSvc.Credentials = New Net.NetworkCredential(xUser.@name, xUser.@password)
     End Sub

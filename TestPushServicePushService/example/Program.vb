@@ -4,7 +4,7 @@ Imports TestPushService.PushService
 Module Program
     Sub Main(ByVal args() As String)
         Dim svc As New PushService
-        ' PushClientExample <name> <password>: an account of the service (002_iAServices/src/App_Data/users.xml)
+        ' PushClientExample <name> <password>: an account of the service (iAServices/src/App_Data/users.xml)
         svc.Credentials = New Net.NetworkCredential(args(0), args(1))
         Dim strTitle As String = "Example " & Now.ToString("HH:mm:ss")
         Console.WriteLine("pushBrowserChannel ""{0}"":", strTitle)
