@@ -501,7 +501,7 @@ Public Class PushService
                     End If
                 End If
 
-                If intPriority > 0 Then
+                If intPriority > pushPriority.none Then
                     If Not .Priority = intPriority Then
                         .Priority = intPriority
                         MergeBrowserListData = True
